@@ -26,3 +26,31 @@ Public Class ProcessNotification
         End SyncLock
     End Sub
 End Class
+
+Module Settings
+    Public Const CheckKey As String = "SOFTWARE\HealthMonitor\Check\CheckEvent"
+
+    ' Empties the check's key, so that the next ReadValues starts from an empty registry.
+    Public Sub ClearRegistry()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(CheckKey, False)
+    End Sub
+
+    ' The loaded filters as "KIND value", sorted.
+    Public Function LoadedFilters() As String()
+        Dim filters As New List(Of String)
+        For i As Integer = 0 To Module1.EventFiltersNumber - 1
+            filters.Add(Module1.EventFilters(1, i) & " " & Module1.EventFilters(0, i))
+        Next
+        filters.Sort()
+        Return filters.ToArray()
+    End Function
+
+    Public Sub SetFilters(ByVal ParamArray kindsAndValues() As String)
+        Module1.EventFiltersNumber = kindsAndValues.Length \ 2
+        ReDim Module1.EventFilters(1, Module1.EventFiltersNumber - 1)
+        For i As Integer = 0 To Module1.EventFiltersNumber - 1
+            Module1.EventFilters(1, i) = kindsAndValues(2 * i)
+            Module1.EventFilters(0, i) = kindsAndValues(2 * i + 1)
+        Next
+    End Sub
+End Module

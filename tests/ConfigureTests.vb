@@ -1,0 +1,34 @@
+Public Class ConfigureTests
+
+    <Fact>
+    Public Sub TheWindowShowsTheStoredFiltersAndWhatItRetrievesIsSaved()
+        ClearRegistry()
+        Module1.ReadValues()
+        SetFilters("ID", "4625", "SO", "Disk", "ME", "full")
+        Module1.WriteValues()
+
+        Dim form As New FrmConfigure()
+        form.Show()
+        Application.DoEvents()
+        Dim shown As New List(Of String)
+        For Each category As TreeNode In form.TreeView2.Nodes
+            For Each filter As TreeNode In category.Nodes
+                shown.Add(category.Text & ": " & filter.Text)
+            Next
+        Next
+        Assert.Equal({"Event ID: 4625", "Event Message: full", "Event Source: Disk"}, shown)
+        Assert.True(form.RadioButton47.Checked)
+
+        form.TreeView2.Nodes(4).Nodes.Add("Warning")
+        form.TreeView2.Nodes(3).Nodes(0).Remove()
+        form.CheckBox2.Checked = True
+        Assert.True(GetType(FrmConfigure).GetMethod("RetrieveValues", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, Nothing))
+        Module1.WriteValues()
+        form.Dispose()
+
+        Module1.ReadValues()
+        Assert.True(Module1.LoggingEnabled)
+        Assert.Equal({"ID 4625", "TY Warning", "ME full"}.OrderBy(Function(f) f), LoadedFilters())
+    End Sub
+
+End Class
