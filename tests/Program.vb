@@ -12,8 +12,10 @@ Module Program
         Dim passed As Integer = 0
         Dim failed As Integer = 0
         Dim finished As New ManualResetEvent(False)
-        ' A fresh, empty registry for this run.
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(IO.Path.GetTempPath(), "hmplugin-tests-" & Guid.NewGuid().ToString()))
+        ' A fresh, empty registry and event log for this run.
+        Dim store As String = IO.Path.Combine(IO.Path.GetTempPath(), "hmplugin-tests-" & Guid.NewGuid().ToString())
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(store, "registry"))
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & IO.Path.Combine(store, "eventlog"))
         Module1.CallerNamespace = GetType(Program).Namespace
 
         Using runner As AssemblyRunner = AssemblyRunner.WithoutAppDomain(Assembly.GetEntryAssembly().Location)

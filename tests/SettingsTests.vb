@@ -7,6 +7,7 @@ Public Class SettingsTests
         Dim defaults As String() = LoadedFilters()
         Assert.Equal(15, defaults.Length)
         Assert.Contains("TY Information", defaults)
+        Assert.Equal(Environment.MachineName, Module1.Hostname)
 
         ' Read back: nothing is missing from the registry any more.
         Logging.Lines.Clear()

@@ -22,6 +22,14 @@ Module Program
         Select Case If(args.Length > 0, args(0), "")
             Case "configure"
                 Application.Run(CType(Activator.CreateInstance(Plugin.GetType("HM_Plugin.FrmConfigure")), Form))
+            Case "start"
+                CallPlugin("TimerStart")
+                Console.ReadLine()
+                CallPlugin("TimerStop")
+                ' The monitoring thread is suspended, not ended: leave without waiting for it.
+                Environment.Exit(0)
+            Case "event"
+                EventLog.WriteEntry(args(2), args(4), [Enum].Parse(GetType(EventLogEntryType), args(1)), CInt(args(3)))
             Case "status"
                 Console.WriteLine(CallPlugin("GetLastStatus"))
                 Console.WriteLine(CallPlugin("GetLastStatusDetails"))
@@ -49,7 +57,7 @@ Module Program
                 Dim icon As Image = CallPlugin("CheckIcon")
                 Console.WriteLine(If(icon Is Nothing, "CheckIcon returned Nothing", icon.Width & "x" & icon.Height))
             Case Else
-                Console.Error.WriteLine("Usage: Host.exe configure|status|export|import FILE|fields|icon")
+                Console.Error.WriteLine("Usage: Host.exe configure|start|event TYPE SOURCE ID MESSAGE|status|export|import FILE|fields|icon")
                 Return 2
         End Select
         Return 0

@@ -1,0 +1,45 @@
+Imports System.Threading
+
+Public Class MonitoringTests
+
+    Private Shared Function Notifications() As Object()()
+        SyncLock ProcessNotification.Calls
+            Return ProcessNotification.Calls.ToArray()
+        End SyncLock
+    End Function
+
+    ' TimerStart can run once per process, so start, status and stop are one test.
+    <Fact>
+    Public Sub ANewEntryReachesTheHostAndItsStatusIsStoredUntilTimerStop()
+        ClearRegistry()
+        Module1.ReadValues()
+        Module1.LoggingEnabled = True
+        Module1.WriteValues()
+        Logging.Rows.Clear()
+        Dim started As DateTime = Now.AddSeconds(-1)
+
+        Module1.TimerStart()
+        ' The subscription begins on the monitoring thread: write until an entry is seen.
+        Dim deadline As DateTime = Now.AddSeconds(20)
+        Do Until Notifications().Length > 0 OrElse Now > deadline
+            EventLog.WriteEntry("Disk", "Disk full", EventLogEntryType.Error, 7)
+            Thread.Sleep(1000)
+        Loop
+        Thread.Sleep(1000)
+        Module1.TimerStop()
+
+        Dim calls As Object()() = Notifications()
+        Assert.NotEmpty(calls)
+        Assert.Equal(2, calls(0)(2))
+        Assert.Contains("Message:         Disk full", CStr(calls(0)(5)))
+        Assert.Equal({2, 3}, Logging.Rows.Take(2).Select(Function(row) CInt(row(2))))
+        Assert.Equal(3, Module1.GetLastStatus())
+        Assert.Contains("Event:           7", Module1.GetLastStatusDetails())
+        Assert.InRange(Module1.GetLastCheckTime(), started, Now)
+
+        EventLog.WriteEntry("Disk", "Disk full", EventLogEntryType.Error, 7)
+        Thread.Sleep(1500)
+        Assert.Equal(calls.Length, Notifications().Length)
+    End Sub
+
+End Class
