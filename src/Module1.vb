@@ -69,9 +69,8 @@ Module Module1
         Try
             Dim Icone As Bitmap
             Dim IconStream As IO.Stream
-            ' The resource is looked up in the assembly of the method calling CheckIcon, so the
-            ' embedded name there must match IconName.
-            IconStream = System.Reflection.Assembly.GetCallingAssembly.GetManifestResourceStream(IconName)
+            ' The resource is embedded in the plug-in's own assembly under IconName.
+            IconStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(IconName)
             Icone = New Bitmap(IconStream)
             Return Icone
         Catch ex As Exception
