@@ -809,11 +809,10 @@ Module Module1
                 ValidationOk = True
             End If
 
+            ' The file's own filters are checked, as many as its EventFiltersNumber just read. A
+            ' missing count, or -1, checks none.
             Dim i As Integer
-            i = EventFiltersNumber
-            If Not i = -1 Then
-                ReDim EventFilters(1, i - 1)
-            End If
+            i = Val(LastValue)
             Do While (i > 0)
                 i = i - 1
                 LastValue = SearchParameter(objXMLDoc, "EventFilters_0_" & i)
