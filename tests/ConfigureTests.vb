@@ -28,7 +28,7 @@ Public Class ConfigureTests
 
         Module1.ReadValues()
         Assert.True(Module1.LoggingEnabled)
-        Assert.Equal({"ID 4625", "TY Warning", "ME full"}.OrderBy(Function(f) f), LoadedFilters())
+        Assert.Equal({"ID 4625", "ME full", "TY Warning"}, LoadedFilters())
     End Sub
 
 End Class

@@ -28,11 +28,9 @@ Public Class ProcessNotification
 End Class
 
 Module Settings
-    Public Const CheckKey As String = "SOFTWARE\HealthMonitor\Check\CheckEvent"
-
     ' Empties the check's key, so that the next ReadValues starts from an empty registry.
     Public Sub ClearRegistry()
-        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(CheckKey, False)
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\HealthMonitor\Check\CheckEvent", False)
     End Sub
 
     ' The loaded filters as "KIND value", sorted.
