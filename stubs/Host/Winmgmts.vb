@@ -8,6 +8,15 @@ Imports System.Threading
 <ProgId("winmgmts")>
 Public Class Winmgmts
 
+    ' GetObject binds "winmgmts:{...}!\\MACHINE\root\cimv2". Only this machine is reachable here,
+    ' so another machine fails as WMI fails for a machine it cannot reach.
+    Public Sub Bind(ByVal moniker As String)
+        Dim machine As String = moniker.Split({"!\\"}, StringSplitOptions.None)(1).Split("\"c)(0)
+        If machine <> "." AndAlso String.Compare(machine, Environment.MachineName, True) <> 0 Then
+            Throw New COMException("The RPC server is unavailable.", &H800706BA)
+        End If
+    End Sub
+
     ' Only "Select * from Win32_ComputerSystem" is asked: one item, this machine.
     Public Function ExecQuery(ByVal query As String) As Object
         Return New Object() {New Win32_ComputerSystem()}
