@@ -273,17 +273,24 @@ Module Module1
             ' Settings are loaded first because RunCheck reads Hostname and the filters.
             ReadValues()
             If CheckEnabled = True Then
-                ' A Thread can be started only once. A second TimerStart throws, and the exception
-                ' is logged here.
-                CheckEventThread.Start()
+                ' A Thread can be started only once: one that TimerStop suspended is resumed, and
+                ' one that ended on an error is replaced. A TimerStart while monitoring runs
+                ' throws, and the exception is logged here.
+                If (CheckEventThread.ThreadState And (ThreadState.Suspended Or ThreadState.SuspendRequested)) <> 0 Then
+                    CheckEventThread.Resume()
+                Else
+                    If (CheckEventThread.ThreadState And ThreadState.Stopped) <> 0 Then CheckEventThread = New Thread(AddressOf RunCheck)
+                    CheckEventThread.Start()
+                End If
             End If
         Catch ex As Exception
             Log(ex.ToString)
         End Try
     End Sub
     Public Sub TimerStop()
-        ' Suspend leaves the thread and its WMI subscription in place, paused.
-        CheckEventThread.Suspend()
+        ' Suspend leaves the thread and its WMI subscription in place, paused. A thread that never
+        ' started, or that ended, has nothing to pause.
+        If CheckEventThread.IsAlive Then CheckEventThread.Suspend()
     End Sub
 
     #End Region
@@ -686,6 +693,12 @@ Module Module1
             Result = 2
             ResultDetails = "Error performing check"
             Log(ex.ToString)
+            Notify(Result, ResultDetails)
+            LastTime = Now
+            LastResult = Result
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\GetLastStatus", Result)
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\GetLastStatusDetails", ResultDetails)
+            WriteStringValue("HKLM\SOFTWARE\HealthMonitor\Check\" & _Name & "\GetLastCheckTime", Now.ToString(myDTFI))
         End Try
 
     End Sub

@@ -8,11 +8,31 @@ Public Class MonitoringTests
         End SyncLock
     End Function
 
-    ' TimerStart can run once per process, so start, status and stop are one test.
+    ' Module1 holds one monitoring thread for the process, so its cases run in order in one test.
     <Fact>
     Public Sub ANewEntryReachesTheHostAndItsStatusIsStoredUntilTimerStop()
         ClearRegistry()
+        ProcessNotification.Calls.Clear()
         Module1.ReadValues()
+        Module1.Hostname = "unreachable-host"
+        Module1.WriteValues()
+
+        ' A machine WMI cannot reach ends the monitoring thread with an error that is sent and stored.
+        Module1.TimerStart()
+        Dim deadline As DateTime = Now.AddSeconds(10)
+        Do Until Notifications().Length > 0 OrElse Now > deadline
+            Thread.Sleep(200)
+        Loop
+        Thread.Sleep(1000)
+        Module1.TimerStop()
+        Assert.Equal(1, Notifications().Length)
+        Assert.Equal(2, Notifications()(0)(2))
+        Assert.Equal("Error performing check", Notifications()(0)(5))
+        Assert.Equal(2, Module1.GetLastStatus())
+
+        ProcessNotification.Calls.Clear()
+        Module1.ReadValues()
+        Module1.Hostname = Environment.MachineName
         Module1.LoggingEnabled = True
         Module1.WriteValues()
         Logging.Rows.Clear()
@@ -20,7 +40,7 @@ Public Class MonitoringTests
 
         Module1.TimerStart()
         ' The subscription begins on the monitoring thread: write until an entry is seen.
-        Dim deadline As DateTime = Now.AddSeconds(20)
+        deadline = Now.AddSeconds(20)
         Do Until Notifications().Length > 0 OrElse Now > deadline
             EventLog.WriteEntry("Disk", "Disk full", EventLogEntryType.Error, 7)
             Thread.Sleep(1000)
@@ -40,6 +60,15 @@ Public Class MonitoringTests
         EventLog.WriteEntry("Disk", "Disk full", EventLogEntryType.Error, 7)
         Thread.Sleep(1500)
         Assert.Equal(calls.Length, Notifications().Length)
+
+        ' TimerStart after TimerStop resumes monitoring, from the entry written while it was stopped.
+        Module1.TimerStart()
+        deadline = Now.AddSeconds(10)
+        Do Until Notifications().Length > calls.Length OrElse Now > deadline
+            Thread.Sleep(200)
+        Loop
+        Module1.TimerStop()
+        Assert.True(Notifications().Length > calls.Length)
     End Sub
 
 End Class
