@@ -330,6 +330,7 @@ Module Module1
             ' ValueCount counts values, not subkeys. A missing key makes OpenSubKey return
             ' Nothing, and the count falls back to 0.
             CountSubKey = myKey.ValueCount
+            myKey.Close()
         Catch ex As Exception
             CountSubKey = 0
         End Try
@@ -343,6 +344,7 @@ Module Module1
             myKey = Registry.LocalMachine.OpenSubKey(KeyName, False)
             myvalues = myKey.GetValueNames
             Dim i As Object = myKey.ValueCount
+            myKey.Close()
             WS = CreateObject("Wscript.Shell")
             ' Values are deleted from the last index down, using the names read before any
             ' deletion.
@@ -363,6 +365,8 @@ Module Module1
             key = Registry.LocalMachine.OpenSubKey(KeyName, False)
             If key Is Nothing Then
                 ExistKey = False
+            Else
+                key.Close()
             End If
         Catch ex As Exception
             ExistKey = False
@@ -510,6 +514,7 @@ Module Module1
                     EventFilters(0, i) = key.GetValue(Value)
                     i = i + 1
                 Next
+                key.Close()
             ElseIf EventFiltersNumber = 0 Then
                 SetDefaultFilters()
                 ReadValueNoProblem = False
