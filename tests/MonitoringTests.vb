@@ -8,6 +8,16 @@ Public Class MonitoringTests
         End SyncLock
     End Function
 
+    ' Waits until no notification has come for a while, so that the monitoring thread has stored
+    ' what it handled and is waiting for the next entry, or has ended, when TimerStop suspends it.
+    Private Shared Sub WaitUntilQuiet()
+        Dim count As Integer
+        Do
+            count = Notifications().Length
+            Thread.Sleep(1500)
+        Loop Until Notifications().Length = count
+    End Sub
+
     ' Module1 holds one monitoring thread for the process, so its cases run in order in one test.
     <Fact>
     Public Sub ANewEntryReachesTheHostAndItsStatusIsStoredUntilTimerStop()
@@ -23,7 +33,7 @@ Public Class MonitoringTests
         Do Until Notifications().Length > 0 OrElse Now > deadline
             Thread.Sleep(200)
         Loop
-        Thread.Sleep(1000)
+        WaitUntilQuiet()
         Module1.TimerStop()
         Assert.Equal(1, Notifications().Length)
         Assert.Equal(2, Notifications()(0)(2))
@@ -45,7 +55,7 @@ Public Class MonitoringTests
             EventLog.WriteEntry("Disk", "Disk full", EventLogEntryType.Error, 7)
             Thread.Sleep(1000)
         Loop
-        Thread.Sleep(1000)
+        WaitUntilQuiet()
         Module1.TimerStop()
 
         Dim calls As Object()() = Notifications()
@@ -67,6 +77,7 @@ Public Class MonitoringTests
         Do Until Notifications().Length > calls.Length OrElse Now > deadline
             Thread.Sleep(200)
         Loop
+        WaitUntilQuiet()
         Module1.TimerStop()
         Assert.True(Notifications().Length > calls.Length)
     End Sub
