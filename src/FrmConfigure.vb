@@ -31,12 +31,14 @@ Public Class FrmConfigure
         'REQUEST CONFIRMATION
         Dim answer As Integer
         answer = MsgBox("Do you want to save parameters ?", MsgBoxStyle.YesNoCancel, "Healthmonitor")
-        ' Only Yes saves. No and Cancel both let the form close.
+        ' Only Yes saves. No lets the form close, and Cancel keeps it open.
         Select Case answer
             Case Is = MsgBoxResult.Yes
                 If RetrieveValues() = True Then
                     WriteValues()
                 End If
+            Case Is = MsgBoxResult.Cancel
+                e.Cancel = True
         End Select
 
     End Sub

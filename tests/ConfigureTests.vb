@@ -1,5 +1,19 @@
 Public Class ConfigureTests
 
+    ' Closes the window and answers its question with the button named.
+    Private Shared Sub CloseAnswering(ByVal form As Form, ByVal answer As String)
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each question As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToArray()
+                                       timer.Stop()
+                                       question.Controls.OfType(Of Button)().First(Function(b) b.Text = answer).PerformClick()
+                                   Next
+                               End Sub
+        timer.Start()
+        form.Close()
+        timer.Dispose()
+    End Sub
+
     <Fact>
     Public Sub TheWindowShowsTheStoredFiltersAndWhatItRetrievesIsSaved()
         ClearRegistry()
@@ -29,6 +43,25 @@ Public Class ConfigureTests
         Module1.ReadValues()
         Assert.True(Module1.LoggingEnabled)
         Assert.Equal({"ID 4625", "ME full", "TY Warning"}, LoadedFilters())
+    End Sub
+
+    <Fact>
+    Public Sub CancelOnClosingKeepsTheWindowAndYesSavesIt()
+        ClearRegistry()
+        Module1.ReadValues()
+        Dim form As New FrmConfigure()
+        form.Show()
+        Application.DoEvents()
+        form.CheckBox2.Checked = True
+
+        CloseAnswering(form, "Cancel")
+        Assert.False(form.IsDisposed)
+        Assert.True(form.CheckBox2.Checked)
+
+        CloseAnswering(form, "Yes")
+        Assert.True(form.IsDisposed)
+        Module1.ReadValues()
+        Assert.True(Module1.LoggingEnabled)
     End Sub
 
 End Class
