@@ -145,20 +145,16 @@ Module Module1
 
     Public Function Notify(ByVal Result As Integer, ByVal MessageString As String)
         Try
-            Dim assembly_types() As Type = System.Reflection.Assembly.GetEntryAssembly.GetTypes
             Dim BindingFl As System.Reflection.BindingFlags = BindingFlags.InvokeMethod Or _
                 BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static
             ' The type and method are looked up by name in the entry assembly. CallerNamespace
             ' must be set before any call, or GetType returns Nothing and the call fails.
             Dim tControle As System.Type = System.Reflection.Assembly.GetEntryAssembly.GetType(CallerNamespace & ".ProcessNotification")
             Dim met As System.Reflection.MethodInfo = tControle.GetMethod("ProcessNotificationEngine", BindingFl)
-            Dim obj As Object = Nothing
 
-            Dim dc As New Object
             ' The seven arguments must match ProcessNotificationEngine in order and count: host,
             ' check name, new result, previous result, previous time, details, True.
-            Dim dc2(6) As Object
-            dc = dc2
+            Dim dc(6) As Object
 
             dc(0) = Hostname
             dc(1) = _Name
@@ -168,7 +164,7 @@ Module Module1
             dc(5) = MessageString
             dc(6) = True
 
-            met.Invoke(obj, dc)
+            met.Invoke(Nothing, dc)
         Catch ex As Exception
             Log(ex.ToString)
         End Try
@@ -190,12 +186,10 @@ Module Module1
         End If
 
         Try
-            Dim assembly_types() As Type = System.Reflection.Assembly.GetEntryAssembly.GetTypes
             Dim BindingFl As System.Reflection.BindingFlags = BindingFlags.InvokeMethod Or _
                 BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static
             Dim tControle As System.Type = System.Reflection.Assembly.GetEntryAssembly.GetType(CallerNamespace & ".Logging")
             Dim met As System.Reflection.MethodInfo = tControle.GetMethod("Log2DB", BindingFl)
-            Dim obj As Object = Nothing
 
             ' Each row is name, type, value. GetFieldsList holds type then name, so the two tables
             ' use opposite column orders.
@@ -229,9 +223,7 @@ Module Module1
             Fields(8, 1) = "String255"
             Fields(8, 2) = Message
 
-            Dim dc As New Object
-            Dim dc2(4) As Object
-            dc = dc2
+            Dim dc(4) As Object
 
             dc(0) = Hostname
             dc(1) = _Name
@@ -239,7 +231,7 @@ Module Module1
             dc(3) = MessageString
             dc(4) = Fields
 
-            met.Invoke(obj, dc)
+            met.Invoke(Nothing, dc)
         Catch ex As Exception
             Log(ex.ToString)
         End Try
@@ -249,19 +241,15 @@ Module Module1
     ''' every method that calls it.
     ''' </summary>
     Public Function Log(ByVal messagestring As String)
-        Dim assembly_types() As Type = System.Reflection.Assembly.GetEntryAssembly.GetTypes
         Dim BindingFl As System.Reflection.BindingFlags = BindingFlags.InvokeMethod Or _
             BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static
         Dim tControle As System.Type = System.Reflection.Assembly.GetEntryAssembly.GetType(CallerNamespace & ".Logging")
         Dim met As System.Reflection.MethodInfo = tControle.GetMethod("TextFileLogging", BindingFl)
-        Dim obj As Object = Nothing
 
-        Dim dc As New Object
-        Dim dc2(0) As Object
-        dc = dc2
+        Dim dc(0) As Object
 
         dc(0) = "[" & _Name & "] " & messagestring
-        met.Invoke(obj, dc)
+        met.Invoke(Nothing, dc)
     End Function
 
     #End Region
