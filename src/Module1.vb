@@ -328,10 +328,10 @@ Module Module1
         Try
             Dim WS As Object
             Dim myKey As RegistryKey
-            Dim myvalues As Object
+            Dim myvalues As String()
             myKey = Registry.LocalMachine.OpenSubKey(KeyName, False)
             myvalues = myKey.GetValueNames
-            Dim i As Object = myKey.ValueCount
+            Dim i As Integer = myKey.ValueCount
             myKey.Close()
             WS = CreateObject("Wscript.Shell")
             ' Values are deleted from the last index down, using the names read before any
@@ -498,7 +498,7 @@ Module Module1
                     ' The kind is taken from the first two characters of the value name, so
                     ' "SO_12" gives "SO". Array order follows GetValueNames, not the number after
                     ' the underscore.
-                    EventFilters(1, i) = Strings.Left(Value.ToString, 2)
+                    EventFilters(1, i) = Strings.Left(Value, 2)
                     EventFilters(0, i) = key.GetValue(Value)
                     i = i + 1
                 Next
