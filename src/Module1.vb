@@ -784,35 +784,34 @@ Module Module1
             End If
             Dim objXMLDoc As New System.Xml.XmlDocument()
             objXMLDoc.Load(FileName)
-            ' ValidationOk becomes True when any parameter is absent, and the result is its
-            ' negation, so Import returns True only when every parameter was found.
-            Dim ValidationOk As Boolean = False
+            ' Import returns True only when every parameter was found.
+            Dim ValidationFailed As Boolean = False
             Dim LastValue As String
 
             LastValue = SearchParameter(objXMLDoc, "CheckEnabled")
             If LastValue = "**Error**" Then
-                ValidationOk = True
+                ValidationFailed = True
             End If
             LastValue = SearchParameter(objXMLDoc, "LoggingEnabled")
             If LastValue = "**Error**" Then
-                ValidationOk = True
+                ValidationFailed = True
             End If
             LastValue = SearchParameter(objXMLDoc, "ManualRecovery")
             If LastValue = "**Error**" Then
-                ValidationOk = True
+                ValidationFailed = True
             End If
             LastValue = SearchParameter(objXMLDoc, "Hostname")
             If LastValue = "**Error**" Then
-                ValidationOk = True
+                ValidationFailed = True
             End If
             LastValue = SearchParameter(objXMLDoc, "EventFilterLogic")
             If LastValue = "**Error**" Then
-                ValidationOk = True
+                ValidationFailed = True
             End If
 
             LastValue = SearchParameter(objXMLDoc, "EventFiltersNumber")
             If LastValue = "**Error**" Then
-                ValidationOk = True
+                ValidationFailed = True
             End If
 
             ' The file's own filters are checked, as many as its EventFiltersNumber just read. A
@@ -823,18 +822,18 @@ Module Module1
                 i = i - 1
                 LastValue = SearchParameter(objXMLDoc, "EventFilters_0_" & i)
                 If LastValue = "**Error**" Then
-                    ValidationOk = True
+                    ValidationFailed = True
                 End If
                 LastValue = SearchParameter(objXMLDoc, "EventFilters_1_" & i)
                 If LastValue = "**Error**" Then
-                    ValidationOk = True
+                    ValidationFailed = True
                 End If
             Loop
 
             ' With Simulate the file is only checked and nothing in memory changes. Settings are
             ' applied only when no parameter was missing, and nothing is written to the registry
             ' here.
-            If Simulate = False And ValidationOk = False Then
+            If Simulate = False And ValidationFailed = False Then
                 CheckEnabled = SearchParameter(objXMLDoc, "CheckEnabled")
                 LoggingEnabled = SearchParameter(objXMLDoc, "LoggingEnabled")
                 ManualRecovery = SearchParameter(objXMLDoc, "ManualRecovery")
@@ -857,7 +856,7 @@ Module Module1
                 End If
 
             End If
-            Return Not ValidationOk
+            Return Not ValidationFailed
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
